@@ -426,7 +426,7 @@ Module Bioinfo
 
             Do
                 i = allLines.IndexOf("@", i + 1)
-                If i > 0 Then count = count + 1
+                If i >= 0 Then count = count + 1
             Loop While i >= 0
 
             Ende = count
@@ -602,7 +602,7 @@ Module Bioinfo
         sr.Dispose()
         reader.Dispose()
 
-        ReDim b(count)
+        ReDim b(count - 1)
 
         reader = New System.IO.FileStream(filename, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
         sr = New IO.StreamReader(reader)
@@ -710,9 +710,9 @@ Module Bioinfo
 
             t1 = s1(9).Split(",")
             For j = 0 To t1.GetUpperBound(0)
-                ' An element that does not start with a digit loses its first character before
-                ' Val.
-                If Char.IsDigit(t1(j).Chars(0)) Then
+                ' The empty element after the final comma gives 0. Any other element that does
+                ' not start with a digit loses its first character before Val.
+                If t1(j) = "" OrElse Char.IsDigit(t1(j).Chars(0)) Then
                     refFlat(i).exonStarts(j) = Val(t1(j))
                 Else
                     refFlat(i).exonStarts(j) = Val(Mid(t1(j), 2))
@@ -721,7 +721,7 @@ Module Bioinfo
 
             t2 = s1(10).Split(",")
             For j = 0 To t2.GetUpperBound(0)
-                If Char.IsDigit(t2(j).Chars(0)) Then
+                If t2(j) = "" OrElse Char.IsDigit(t2(j).Chars(0)) Then
                     refFlat(i).exonEnds(j) = Val(t2(j))
                 Else
                     refFlat(i).exonEnds(j) = Val(Mid(t2(j), 2))
@@ -885,8 +885,8 @@ Module Bioinfo
                     xrefs(n).giIDInt = 0
                 End If
 
+                n = n + 1
             End If
-            n = n + 1
         Next
 
         ReDim Preserve xrefs(n - 1)
