@@ -1351,7 +1351,7 @@ Module Bioinfo
 
         For i = 0 To n.Length - 1
 
-            Select Case n
+            Select Case bytes(i)
                 Case Asc("T"), Asc("t"), Asc("U"), Asc("u") : m = 0
                 Case Asc("C"), Asc("c") : m = 1
                 Case Asc("A"), Asc("a") : m = 2
@@ -1360,7 +1360,7 @@ Module Bioinfo
             End Select
 
 
-            v = v + m * (n.Length - 1 - i)
+            v = v + m * 4 ^ (n.Length - 1 - i)
         Next
 
         Return v
@@ -1919,17 +1919,12 @@ Module Bioinfo
             Next
         Next
 
-        ' This requires bestScore > 0, meaning at least one equal or 'X' base pair; otherwise
-        ' besti and bestj stay 0.
         i = besti
         j = bestj
-        align1(0) = seq1Bytes(i - 1)
-        align2(0) = seq2Bytes(j - 1)
-        alignQ1(0) = phred(i - 1)
 
-        cou = 1
-        flag = 1
-        aligning = 1
+        cou = 0
+        flag = 0
+        aligning = 0
 
         While fm(i, j) > 0
             i = i - 1
@@ -2010,8 +2005,8 @@ Module Bioinfo
         End If
 
         If s1s.Length < s2s.Length Then
-            s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
             sqs = sqs + VBstring(" "c, s2s.Length - s1s.Length)
+            s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
         End If
 
         If aaa.Length < s1s.Length Then
@@ -2112,15 +2107,11 @@ Module Bioinfo
 
         i = bestixy
         j = bestjxy
-        align1(0) = seq1Bytes(i - 1)
-        align2(0) = seq2Bytes(j - 1)
-        alignQ1(0) = phred(i - 1)
-        alignQ2(0) = phred2(j - 1)
 
-        cou = 1
-        flag = 1
-        aligning = 1
-        aligningQ2 = 1
+        cou = 0
+        flag = 0
+        aligning = 0
+        aligningQ2 = 0
 
         While fm(i, j) > 0
             i = i - 1
@@ -2204,11 +2195,14 @@ Module Bioinfo
             s1sq = s1sq + VBstring(" "c, n1 - bestixy)
         End If
 
-        If s1s.Length > s2s.Length Then s2s = s2s + VBstring(" "c, s1s.Length - s2s.Length)
+        If s1s.Length > s2s.Length Then
+            sqs1 = sqs1 + VBstring(" "c, s1s.Length - s2s.Length)
+            s2s = s2s + VBstring(" "c, s1s.Length - s2s.Length)
+        End If
 
         If s1s.Length < s2s.Length Then
-            s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
             s1sq = s1sq + VBstring(" "c, s2s.Length - s1s.Length)
+            s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
         End If
 
         If aaa.Length < s1s.Length Then aaa = aaa + VBstring(" "c, s1s.Length - aaa.Length)
@@ -2694,23 +2688,17 @@ Module Bioinfo
 
         i = bestixy
         j = bestjxy
-        align1(0) = seq1Bytes(i - 1)
-        align2(0) = seq2Bytes(j - 1)
-        alignQ1(0) = phred(i - 1)
-        alignQ2(0) = phred2(j - 1)
 
-        cou = 1
-        flag = 1
-        aligning = 1
-        aligningQ2 = 1
+        cou = 0
+        flag = 0
+        aligning = 0
+        aligningQ2 = 0
 
         While fm(i, j) > 0
 
             s = fm(i - 1, j - 1)
             ss = fm(i - 1, j)
             mms = fm(i, j - 1)
-
-            If s = 0 And ss = 0 And mms = 0 Then Exit While
 
             If s >= ss And s >= mms Then
                 i = i - 1
@@ -2811,13 +2799,13 @@ Module Bioinfo
         End If
 
         If s1s.Length > s2s.Length Then
+            sqs1 = sqs1 + VBstring(" "c, s1s.Length - s2s.Length)
             s2s = s2s + VBstring(" "c, s1s.Length - s2s.Length)
-
         End If
         If s1s.Length < s2s.Length Then
 
-            s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
             s1sq = s1sq + VBstring(" "c, s2s.Length - s1s.Length)
+            s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
         End If
 
         If aaa.Length < s1s.Length Then aaa = aaa + VBstring(" "c, s1s.Length - aaa.Length)
@@ -3027,7 +3015,7 @@ Module Bioinfo
                 Case Else : v = 0
             End Select
 
-            value = value + v * (4 ^ (k - i))
+            value = value + CULng(v) * CULng(4 ^ (k - i))
         Next
 
         Return value
