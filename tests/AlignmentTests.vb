@@ -1,9 +1,5 @@
 Public Class AlignmentTests
 
-    Private Shared Function Bytes(ByVal s As String) As Byte()
-        Return System.Text.Encoding.ASCII.GetBytes(s)
-    End Function
-
     Private Shared Function Layout(ByVal a As AlignmentResultStru) As String
         Return String.Join(";", a.seq1, a.qual1, a.aligns, a.seq2, a.qual2, a.match, a.mismatch, a.gap, a.score, a.alignLength)
     End Function

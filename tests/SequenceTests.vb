@@ -1,9 +1,5 @@
 Public Class SequenceTests
 
-    Private Shared Function Bytes(ByVal s As String) As Byte()
-        Return System.Text.Encoding.ASCII.GetBytes(s)
-    End Function
-
     <Fact>
     Public Sub SequencesAreCleanedAndConverted()
         Assert.Equal("ACGTU", MakeItRAW_DNA("acg-tuN x"))
