@@ -424,12 +424,15 @@ Module Bioinfo
             count = 0
             i = -1
 
+            ' Each record takes four lines, so the line feeds are counted; a '@' in a quality line
+            ' is not a header. Rounding to the nearest record lets a missing last line feed or one
+            ' blank line at the end add no record.
             Do
-                i = allLines.IndexOf("@", i + 1)
+                i = allLines.IndexOf(vbLf, i + 1)
                 If i >= 0 Then count = count + 1
             Loop While i >= 0
 
-            Ende = count
+            Ende = (count + 2) \ 4
             allLines = ""
             sr.Close()
             reader.Close()
@@ -445,15 +448,23 @@ Module Bioinfo
         count = 0
 
         ' Reads lines until the Anfang-th line starting with '@'; at exit, lastLine holds that
-        ' header.
+        ' header. The three lines after each earlier header are passed over, so a quality line
+        ' that starts with '@' is not counted.
         Do
             lastLine = sr.ReadLine
             If lastLine.StartsWith("@") Then count = count + 1
             If count = Anfang Then Exit Do
+            If lastLine.StartsWith("@") Then
+                sr.ReadLine()
+                sr.ReadLine()
+                sr.ReadLine()
+            End If
 
             If sr.EndOfStream Then
                 ' If the file ends before record Anfang, the result is a one-element array with
                 ' nothing filled in.
+                sr.Close()
+                reader.Close()
                 Return New FASTAstru(0) {}
             End If
         Loop
@@ -532,8 +543,13 @@ Module Bioinfo
         Do Until sr.EndOfStream
             lastLine = sr.ReadLine
 
+            ' The sequence, '+' and quality lines of the record are passed over, so a quality
+            ' line that starts with '@' is not counted.
             If lastLine.StartsWith("@") Then
                 count = count + 1
+                sr.ReadLine()
+                sr.ReadLine()
+                sr.ReadLine()
             End If
         Loop
 
@@ -1492,7 +1508,8 @@ Module Bioinfo
     End Function
 
     ''' <summary>
-    ''' Only upper-case A, C, G, T and U are complemented here, and the input is not upper-cased.
+    ''' Only upper-case A, C, G, T and U are complemented here, and the input is not upper-cased;
+    ''' any other byte is copied unchanged to the mirrored position.
     ''' </summary>
     Public Function ReverseCompliment(ByRef dna As Byte()) As Byte()
         Dim i, m As Integer
@@ -1516,6 +1533,7 @@ Module Bioinfo
                 Case Asc("T"), Asc("U") : revComp(m - i) = RevC_A
                 Case Asc("G") : revComp(m - i) = RevC_C
                 Case Asc("C") : revComp(m - i) = RevC_G
+                Case Else : revComp(m - i) = dna(i)
             End Select
         Next
 
@@ -3084,6 +3102,8 @@ Module Bioinfo
 
         Loop While Sr.EndOfStream = False
 
+        Sr.Close()
+        Fs.Close()
         ReDim Preserve Answer(i - 1)
         Return Answer
     End Function

@@ -1,7 +1,7 @@
 Public Class ReaderTests
 
     Private Const Fasta As String = ">seq1 first" & vbLf & "ACgt nn" & vbLf & "  acg-T  " & vbLf & vbLf & ">seq2" & vbLf & "TTaa" & vbLf
-    Private Const Fastq As String = "@r1" & vbLf & "ACGT" & vbLf & "+" & vbLf & "IIII" & vbLf & "@r2" & vbLf & "GGCC" & vbLf & "+" & vbLf &
+    Private Const Fastq As String = "@r1" & vbLf & "ACGT" & vbLf & "+" & vbLf & "@I@I" & vbLf & "@r2" & vbLf & "GGCC" & vbLf & "+" & vbLf &
                                     "HHHH" & vbLf & "@r3" & vbLf & "TTAA" & vbLf & "+" & vbLf & "JJJJ" & vbLf
 
     Private Shared Function Seqs(ByVal f As FASTAstru()) As String()
