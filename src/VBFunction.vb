@@ -233,7 +233,9 @@ Module VBFunction
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetFileNameWithPathWOExt(ByVal fn As String) As String
-        ' The backslash dropped by GetFilePath is put back between the folder and the bare name.
+        ' The backslash dropped by GetFilePath is put back between the folder and the bare name;
+        ' a name with no folder part comes back without one.
+        If fn.LastIndexOf("\") < 0 Then Return GetFileNameWithoutPathExt(fn)
         Return GetFilePath(fn) & "\" & GetFileNameWithoutPathExt(fn)
     End Function
 

@@ -247,7 +247,8 @@ Module ZMath
         ' line is the k = 0 term.
         temp = erfinv_c(k) / (2 * k + 1) * td ^ (2 * k + 1)
         Dim t As Integer
-        t = -Int(Math.Log10(temp))
+        ' At z = 0 and below the logarithm has no finite value, and t stays 0.
+        If temp > 0 Then t = -Int(Math.Log10(temp))
         e = temp
         Dim terms As Integer
         ' The series converges more slowly as z nears 1, so more terms are summed there.
@@ -591,9 +592,15 @@ Module ZMath
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function FisherExactTest(ByVal a As Integer, ByVal b As Integer, ByVal c As Integer, ByVal d As Integer) As Double
-        ' Math.Exp underflows to 0 below about e^-745, so for large tables only the log form keeps
-        ' the value.
-        Return Math.Exp(FisherExactTestLog(a, b, c, d))
+        ' The one-tailed p-value sums this table and every table with the same margins and a larger
+        ' a. Math.Exp underflows to 0 below about e^-745, so for large tables only the log form
+        ' keeps the value of a single table.
+        Dim p As Double = 0
+        Dim k As Integer
+        For k = 0 To Math.Min(b, c)
+            p = p + Math.Exp(FisherExactTestLog(a + k, b - k, c - k, d + k))
+        Next
+        Return p
     End Function
 
     ''' <summary>

@@ -15,6 +15,7 @@ Public Class SequenceTests
         Assert.Equal("NCGTT", ReverseCompliment("AACGN"))
         Assert.Equal("ACGTT", ReverseCompliment("aacgu"))
         Assert.Equal(Bytes("ACGTT"), ReverseCompliment(Bytes("AACGU")))
+        Assert.Equal(Bytes("NgGT"), ReverseCompliment(Bytes("ACgN")))
     End Sub
 
     <Fact>

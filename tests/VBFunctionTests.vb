@@ -41,6 +41,7 @@ Public Class VBFunctionTests
         Assert.Equal("C:\test", GetFilePath("C:\test\AQQ.txt"))
         Assert.Equal("", GetFilePath("AQQ.txt"))
         Assert.Equal("C:\test\AQQ", GetFileNameWithPathWOExt("C:\test\AQQ.txt"))
+        Assert.Equal("AQQ", GetFileNameWithPathWOExt("AQQ.txt"))
     End Sub
 
     <Fact>

@@ -16,9 +16,9 @@ Public Class ZMathTests
     End Sub
 
     <Fact>
-    Public Sub FisherExactTestIsTheProbabilityOfTheTable()
+    Public Sub FisherExactTestSumsTheTablesFromThisOneToTheMostExtreme()
         Assert.Equal(Math.Log(16 / 24), FisherExactTestLog(1, 1, 1, 1), 10)
-        Assert.Equal(16.0 / 70, FisherExactTest(3, 1, 1, 3), 10)
+        Assert.Equal(17.0 / 70, FisherExactTest(3, 1, 1, 3), 10)
     End Sub
 
     <Fact>
@@ -29,6 +29,7 @@ Public Class ZMathTests
         Assert.Equal(erfinvApprox(0.25), erfinvFast(0.25))
         Assert.Equal(0.476936, erfinv(0.5), 5)
         Assert.Equal(1.16309, erfinv(0.9), 2)
+        Assert.Equal({0.0F, -0.476936F}, {erfinv(0), CSng(Math.Round(erfinv(-0.5), 6))})
         Assert.Equal({1.0F, 1.0F, 7 / 6.0F, 127 / 90.0F}, {erfinv_c(0), erfinv_c(1), erfinv_c(2), erfinv_c(3)})
         Assert.Equal(4369 / 2520.0, erfinv_c(4), 5)
     End Sub
