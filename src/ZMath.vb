@@ -246,9 +246,6 @@ Module ZMath
         ' This is the Maclaurin series of erfinv, the sum of c(k)/(2k+1)·(√π/2·z)^(2k+1). This
         ' line is the k = 0 term.
         temp = erfinv_c(k) / (2 * k + 1) * td ^ (2 * k + 1)
-        Dim t As Integer
-        ' At z = 0 and below the logarithm has no finite value, and t stays 0.
-        If temp > 0 Then t = -Int(Math.Log10(temp))
         e = temp
         Dim terms As Integer
         ' The series converges more slowly as z nears 1, so more terms are summed there.
@@ -609,7 +606,6 @@ Module ZMath
     ''' </summary>
     Public Function ColorMapTwo(ByVal min As Double, ByVal max As Double, ByVal value As Double, ByVal ColorScheme As String) As Drawing.Color
 
-        Dim ColorScheme0 As Drawing.Color, ColorScheme1 As Drawing.Color
         Dim R0 As Integer, G0 As Integer, B0 As Integer, R1 As Integer, G1 As Integer, B1 As Integer
         Dim SlopeR As Single, SlopeG As Single, SlopeB As Single
         Dim R As Integer, G As Integer, B As Integer
