@@ -1259,7 +1259,6 @@ Module Bioinfo
     Public Function MakeItRAW_letter(ByVal t As String) As String
         'remove all characters which are not letters
         Dim i As Integer
-        Dim n As Integer = t.Length
         Dim CharCount As Integer = 0
         Dim a As Byte()
 
@@ -1315,10 +1314,7 @@ Module Bioinfo
     End Function
 
     Public Function DNA2RNA(ByVal dna As String) As String
-        Dim rna As String
-
-        rna = dna.ToUpper
-        Return rna.Replace("T", "U")
+        Return dna.ToUpper.Replace("T", "U")
     End Function
 
     Public Function RNA2DNA(ByVal rna As String) As String
@@ -1426,7 +1422,7 @@ Module Bioinfo
 
         ' For example, "ATG" is 2*16 + 0*4 + 3 = 35, which is the position of M in the translation
         ' table.
-        Return CInt(v(0) * 4 * 4 + v(1) * 4 + v(2))
+        Return v(0) * 4 * 4 + v(1) * 4 + v(2)
     End Function
 
     Public Function ID2Codon(ByRef d As Integer) As String
@@ -2255,9 +2251,8 @@ Module Bioinfo
         Dim seq2Bytes As Byte()
         Dim bestScore As Double
         Dim bestI, bestJ As Integer
-        Dim Ia, Io As Integer
         Dim align As AlignmentResultStru
-        Dim s1a, s2a, s3a As String
+        Dim s1a, s2a As String
         Dim align3 As Byte()
 
         seq1Bytes = System.Text.Encoding.ASCII.GetBytes(seq1)
@@ -2311,7 +2306,6 @@ Module Bioinfo
 
             s1a = ""
             s2a = ""
-            s3a = ""
 
             s1a = seq1(i - 1)
             s2a = seq2(j - 1)
@@ -2342,9 +2336,6 @@ Module Bioinfo
 
 
             End While
-
-            Ia = i
-            Io = j
 
             If i > 1 Then
                 s1a = Left(seq1, i - 1) + s1a
@@ -3114,17 +3105,13 @@ Module Bioinfo
     Public Function ReadOneFANSeResult(ByVal t1 As String, ByVal t2 As String) As FANSeResultStru
         Dim Answer As FANSeResultStru
 
-        Dim c, d As String
-
         Dim e() As String
 
-        c = t1
-        d = t2
-        e = c.Split(vbTab)
+        e = t1.Split(vbTab)
         Answer.name = e(0)
         Answer.seq = e(1)
 
-        e = d.Split(vbTab)
+        e = t2.Split(vbTab)
         If e(0) = "F" Then
             Answer.rev = False
         Else
