@@ -1877,7 +1877,6 @@ Module Bioinfo
         Dim besti As Integer
         Dim bestj As Integer
         Dim bestScore As Integer
-        Dim flag As Integer
         Dim seq1Bytes() As Byte
         Dim seq2Bytes() As Byte
         Dim lastColumnStartI, lastColumnStartJ As Integer
@@ -1889,7 +1888,6 @@ Module Bioinfo
         Dim aaa As String
         Dim sqs As String
         Dim cou As Integer
-        Dim aligning As Integer
         Dim n1 As Integer
         Dim n2 As Integer
 
@@ -1937,26 +1935,22 @@ Module Bioinfo
         j = bestj
 
         cou = 0
-        flag = 0
-        aligning = 0
 
         While fm(i, j) > 0
             i = i - 1
             j = j - 1
             align1(cou) = seq1Bytes(i)
-            align2(flag) = seq2Bytes(j)
-            alignQ1(aligning) = phred(i)
+            align2(cou) = seq2Bytes(j)
+            alignQ1(cou) = phred(i)
             cou = cou + 1
-            flag = flag + 1
-            aligning = aligning + 1
         End While
 
         lastColumnStartI = i
         lastColumnStartJ = j
 
         ReDim Preserve align1(cou - 1)
-        ReDim Preserve align2(flag - 1)
-        ReDim Preserve alignQ1(aligning - 1)
+        ReDim Preserve align2(cou - 1)
+        ReDim Preserve alignQ1(cou - 1)
 
         align1 = ReverseByteArray(align1)
         align2 = ReverseByteArray(align2)
@@ -2059,7 +2053,6 @@ Module Bioinfo
         Dim phred As Byte()
         Dim phred2 As Byte()
         Dim bestScore As Integer
-        Dim flag As Integer
         Dim seq1Bytes() As Byte
         Dim seq2Bytes() As Byte
         Dim lastColumnStartI, lastColumnStartJ As Integer
@@ -2070,8 +2063,6 @@ Module Bioinfo
         Dim s2s, sqs1, s1sq As String
         Dim aaa As String
         Dim cou As Integer
-        Dim aligning As Integer
-        Dim aligningQ2 As Integer
         Dim n1 As Integer
         Dim n2 As Integer
 
@@ -2123,21 +2114,15 @@ Module Bioinfo
         j = bestjxy
 
         cou = 0
-        flag = 0
-        aligning = 0
-        aligningQ2 = 0
 
         While fm(i, j) > 0
             i = i - 1
             j = j - 1
             align1(cou) = seq1Bytes(i)
-            align2(flag) = seq2Bytes(j)
-            alignQ1(aligning) = phred(i)
-            alignQ2(aligningQ2) = phred2(j)
+            align2(cou) = seq2Bytes(j)
+            alignQ1(cou) = phred(i)
+            alignQ2(cou) = phred2(j)
             cou = cou + 1
-            flag = flag + 1
-            aligning = aligning + 1
-            aligningQ2 = aligningQ2 + 1
         End While
 
         lastColumnStartI = i
@@ -2145,9 +2130,9 @@ Module Bioinfo
 
 
         ReDim Preserve align1(cou - 1)
-        ReDim Preserve align2(flag - 1)
-        ReDim Preserve alignQ1(aligning - 1)
-        ReDim Preserve alignQ2(aligningQ2 - 1)
+        ReDim Preserve align2(cou - 1)
+        ReDim Preserve alignQ1(cou - 1)
+        ReDim Preserve alignQ2(cou - 1)
         align1 = ReverseByteArray(align1)
         align2 = ReverseByteArray(align2)
         alignQ1 = ReverseByteArray(alignQ1)
@@ -2427,7 +2412,7 @@ Module Bioinfo
         Dim seq2Bytes As Byte()
         Dim bestScore As Integer
         Dim bestI, bestJ As Integer
-        Dim flag As Integer
+        Dim cou As Integer
         Dim Ia, Io As Integer
         Dim align As AlignmentResultStru
         Dim s1a, s2a, s3a As String
@@ -2485,7 +2470,7 @@ Module Bioinfo
             i = bestI
             j = bestJ
 
-            flag = 0
+            cou = 0
             k = 0
 
             While fm(i, j) > 0
@@ -2499,8 +2484,8 @@ Module Bioinfo
                 If s1 = 0 And s2 = 0 And s3 = 0 Then
                     i = i - 1
                     j = j - 1
-                    align1(flag) = seq1Bytes(i)
-                    flag = flag + 1
+                    align1(cou) = seq1Bytes(i)
+                    cou = cou + 1
                     align2(k) = seq2Bytes(j)
                     k = k + 1
                     Exit While
@@ -2509,20 +2494,20 @@ Module Bioinfo
                 If s1 >= s2 And s1 >= s3 Then
                     i = i - 1
                     j = j - 1
-                    align1(flag) = seq1Bytes(i)
-                    flag = flag + 1
+                    align1(cou) = seq1Bytes(i)
+                    cou = cou + 1
                     align2(k) = seq2Bytes(j)
                     k = k + 1
                 ElseIf s2 > s1 And s2 >= s3 Then
                     i = i - 1
-                    align1(flag) = seq1Bytes(i)
-                    flag = flag + 1
+                    align1(cou) = seq1Bytes(i)
+                    cou = cou + 1
                     align2(k) = Asc("-")
                     k = k + 1
                 Else
                     j = j - 1
-                    align1(flag) = Asc("-")
-                    flag = flag + 1
+                    align1(cou) = Asc("-")
+                    cou = cou + 1
                     align2(k) = seq2Bytes(j)
                     k = k + 1
                 End If
@@ -2532,7 +2517,7 @@ Module Bioinfo
             Ia = i
             Io = j
 
-            ReDim Preserve align1(flag - 1)
+            ReDim Preserve align1(cou - 1)
             ReDim Preserve align2(k - 1)
 
             align1 = ReverseByteArray(align1)
@@ -2541,10 +2526,10 @@ Module Bioinfo
             match = 0
             mismatch = 0
             gap = 0
-            align3 = New Byte(flag - 1) {}
+            align3 = New Byte(cou - 1) {}
 
 
-            For i = 0 To flag - 1
+            For i = 0 To cou - 1
 
 
                 If align1(i) = align2(i) Then
@@ -2592,7 +2577,7 @@ Module Bioinfo
             align.mismatch = mismatch
             align.seq1 = s1a
             align.seq2 = s2a
-            align.alignLength = flag
+            align.alignLength = cou
             align.gap = gap
         End If
         align.score = bestScore
@@ -2619,7 +2604,6 @@ Module Bioinfo
         Dim phred As Byte()
         Dim phred2 As Byte()
         Dim bestScore As Integer
-        Dim flag As Integer
         Dim seq1Bytes() As Byte
         Dim seq2Bytes() As Byte
         Dim lastColumnStartI, lastColumnStartJ As Integer
@@ -2630,8 +2614,6 @@ Module Bioinfo
         Dim s2s, sqs1, s1sq As String
         Dim aaa As String
         Dim cou As Integer
-        Dim aligning As Integer
-        Dim aligningQ2 As Integer
         Dim n1 As Integer
         Dim n2 As Integer
         Dim s, ss, mms As Integer
@@ -2699,9 +2681,6 @@ Module Bioinfo
         j = bestjxy
 
         cou = 0
-        flag = 0
-        aligning = 0
-        aligningQ2 = 0
 
         While fm(i, j) > 0
 
@@ -2713,37 +2692,34 @@ Module Bioinfo
                 i = i - 1
                 j = j - 1
                 align1(cou) = seq1Bytes(i)
-                align2(flag) = seq2Bytes(j)
-                alignQ1(aligning) = phred(i)
-                alignQ2(aligningQ2) = phred2(j)
+                align2(cou) = seq2Bytes(j)
+                alignQ1(cou) = phred(i)
+                alignQ2(cou) = phred2(j)
             ElseIf ss >= s And ss >= mms Then
                 i = i - 1
                 align1(cou) = seq1Bytes(i)
-                alignQ1(aligning) = phred(i)
-                align2(flag) = Asc("-")
+                alignQ1(cou) = phred(i)
+                align2(cou) = Asc("-")
                 ' A gap column gets a blank quality character on the side that has the gap.
-                alignQ2(aligningQ2) = Asc(" ")
+                alignQ2(cou) = Asc(" ")
             Else
                 j = j - 1
-                align2(flag) = seq2Bytes(j)
-                alignQ2(aligningQ2) = phred2(j)
+                align2(cou) = seq2Bytes(j)
+                alignQ2(cou) = phred2(j)
                 align1(cou) = Asc("-")
-                alignQ1(aligning) = Asc(" ")
+                alignQ1(cou) = Asc(" ")
             End If
 
             cou = cou + 1
-            flag = flag + 1
-            aligning = aligning + 1
-            aligningQ2 = aligningQ2 + 1
         End While
 
         lastColumnStartI = i
         lastColumnStartJ = j
 
         ReDim Preserve align1(cou - 1)
-        ReDim Preserve align2(flag - 1)
-        ReDim Preserve alignQ1(aligning - 1)
-        ReDim Preserve alignQ2(aligningQ2 - 1)
+        ReDim Preserve align2(cou - 1)
+        ReDim Preserve alignQ1(cou - 1)
+        ReDim Preserve alignQ2(cou - 1)
         align1 = ReverseByteArray(align1)
         align2 = ReverseByteArray(align2)
         alignQ1 = ReverseByteArray(alignQ1)
