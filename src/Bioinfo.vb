@@ -1885,8 +1885,8 @@ Module Bioinfo
         Dim i, j As Integer
         Dim s1s As String
         Dim s2s As String
-        Dim aaa As String
-        Dim sqs As String
+        Dim alignsString As String
+        Dim s1sq As String
         Dim cou As Integer
         Dim n1 As Integer
         Dim n2 As Integer
@@ -1975,8 +1975,8 @@ Module Bioinfo
 
         s1s = System.Text.ASCIIEncoding.ASCII.GetString(align1)
         s2s = System.Text.ASCIIEncoding.ASCII.GetString(align2)
-        sqs = System.Text.ASCIIEncoding.ASCII.GetString(alignQ1)
-        aaa = System.Text.ASCIIEncoding.ASCII.GetString(aligns)
+        s1sq = System.Text.ASCIIEncoding.ASCII.GetString(alignQ1)
+        alignsString = System.Text.ASCIIEncoding.ASCII.GetString(aligns)
 
         ' The parts of each input before and after the walked segment are restored, and spaces are
         ' added so that the columns of seq1, seq2, qual1 and aligns line up. Quality characters
@@ -1987,7 +1987,7 @@ Module Bioinfo
 
         If lastColumnStartI > 0 Then
             s1s = VBLeft(seq1, lastColumnStartI) + s1s
-            sqs = VBstring(" "c, lastColumnStartI) + sqs
+            s1sq = VBstring(" "c, lastColumnStartI) + s1sq
         End If
 
         If lastColumnStartI > lastColumnStartJ Then
@@ -1996,16 +1996,16 @@ Module Bioinfo
 
         If lastColumnStartI < lastColumnStartJ Then
             s1s = VBstring(" "c, lastColumnStartJ - lastColumnStartI) + s1s
-            sqs = VBstring(" "c, lastColumnStartJ - lastColumnStartI) + sqs
+            s1sq = VBstring(" "c, lastColumnStartJ - lastColumnStartI) + s1sq
         End If
 
-        If aaa.Length < s1s.Length Then aaa = VBstring(" "c, s1s.Length - aaa.Length) + aaa
+        If alignsString.Length < s1s.Length Then alignsString = VBstring(" "c, s1s.Length - alignsString.Length) + alignsString
 
         If bestj < n2 Then s2s = s2s + VBRight(seq2, n2 - bestj)
 
         If besti < n1 Then
             s1s = s1s + VBRight(seq1, n1 - besti)
-            sqs = sqs + VBstring(" "c, n1 - besti)
+            s1sq = s1sq + VBstring(" "c, n1 - besti)
         End If
 
         If s1s.Length > s2s.Length Then
@@ -2013,19 +2013,19 @@ Module Bioinfo
         End If
 
         If s1s.Length < s2s.Length Then
-            sqs = sqs + VBstring(" "c, s2s.Length - s1s.Length)
+            s1sq = s1sq + VBstring(" "c, s2s.Length - s1s.Length)
             s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
         End If
 
-        If aaa.Length < s1s.Length Then
-            aaa = aaa + VBstring(" "c, s1s.Length - aaa.Length)
+        If alignsString.Length < s1s.Length Then
+            alignsString = alignsString + VBstring(" "c, s1s.Length - alignsString.Length)
         End If
 
-        align.aligns = aaa
+        align.aligns = alignsString
         align.match = match
         align.mismatch = mismatch
         align.seq1 = s1s
-        align.qual1 = sqs
+        align.qual1 = s1sq
         align.seq2 = s2s
         align.score = bestScore
         align.alignLength = cou
@@ -2060,8 +2060,8 @@ Module Bioinfo
         Dim mismatch As Integer
         Dim i, j As Integer
         Dim s1s As String
-        Dim s2s, sqs1, s1sq As String
-        Dim aaa As String
+        Dim s2s, s2sq, s1sq As String
+        Dim alignsString As String
         Dim cou As Integer
         Dim n1 As Integer
         Dim n2 As Integer
@@ -2096,22 +2096,22 @@ Module Bioinfo
 
         bestScore = 0
 
-        Dim bestixy As Integer
-        Dim bestjxy As Integer
+        Dim besti As Integer
+        Dim bestj As Integer
 
         For i = 1 To seq1.Length
             For j = 1 To seq2.Length
                 If bestScore < fm(i, j) Then
                     bestScore = fm(i, j)
-                    bestixy = i
-                    bestjxy = j
+                    besti = i
+                    bestj = j
                 End If
             Next
         Next
 
 
-        i = bestixy
-        j = bestjxy
+        i = besti
+        j = bestj
 
         cou = 0
 
@@ -2157,12 +2157,12 @@ Module Bioinfo
         s1s = System.Text.ASCIIEncoding.ASCII.GetString(align1)
         s2s = System.Text.ASCIIEncoding.ASCII.GetString(align2)
         s1sq = System.Text.ASCIIEncoding.ASCII.GetString(alignQ1)
-        sqs1 = System.Text.ASCIIEncoding.ASCII.GetString(alignQ2)
-        aaa = System.Text.ASCIIEncoding.ASCII.GetString(aligns)
+        s2sq = System.Text.ASCIIEncoding.ASCII.GetString(alignQ2)
+        alignsString = System.Text.ASCIIEncoding.ASCII.GetString(aligns)
 
         If lastColumnStartJ > 0 Then
             s2s = VBLeft(seq2, lastColumnStartJ) + s2s
-            sqs1 = VBstring(" "c, lastColumnStartJ) + sqs1
+            s2sq = VBstring(" "c, lastColumnStartJ) + s2sq
         End If
 
         If lastColumnStartI > 0 Then
@@ -2173,7 +2173,7 @@ Module Bioinfo
         If lastColumnStartI > lastColumnStartJ Then
             blankstring = VBstring(" "c, lastColumnStartI - lastColumnStartJ)
             s2s = blankstring + s2s
-            sqs1 = blankstring + sqs1
+            s2sq = blankstring + s2sq
         End If
 
         If lastColumnStartI < lastColumnStartJ Then
@@ -2182,20 +2182,20 @@ Module Bioinfo
             s1sq = blankstring + s1sq
         End If
 
-        If aaa.Length < s1s.Length Then aaa = VBstring(" "c, s1s.Length - aaa.Length) + aaa
+        If alignsString.Length < s1s.Length Then alignsString = VBstring(" "c, s1s.Length - alignsString.Length) + alignsString
 
-        If bestjxy < n2 Then
-            s2s = s2s + VBRight(seq2, n2 - bestjxy)
-            sqs1 = sqs1 + VBstring(" "c, n2 - bestjxy)
+        If bestj < n2 Then
+            s2s = s2s + VBRight(seq2, n2 - bestj)
+            s2sq = s2sq + VBstring(" "c, n2 - bestj)
         End If
 
-        If bestixy < n1 Then
-            s1s = s1s + VBRight(seq1, n1 - bestixy)
-            s1sq = s1sq + VBstring(" "c, n1 - bestixy)
+        If besti < n1 Then
+            s1s = s1s + VBRight(seq1, n1 - besti)
+            s1sq = s1sq + VBstring(" "c, n1 - besti)
         End If
 
         If s1s.Length > s2s.Length Then
-            sqs1 = sqs1 + VBstring(" "c, s1s.Length - s2s.Length)
+            s2sq = s2sq + VBstring(" "c, s1s.Length - s2s.Length)
             s2s = s2s + VBstring(" "c, s1s.Length - s2s.Length)
         End If
 
@@ -2204,14 +2204,14 @@ Module Bioinfo
             s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
         End If
 
-        If aaa.Length < s1s.Length Then aaa = aaa + VBstring(" "c, s1s.Length - aaa.Length)
+        If alignsString.Length < s1s.Length Then alignsString = alignsString + VBstring(" "c, s1s.Length - alignsString.Length)
 
-        align.aligns = aaa
+        align.aligns = alignsString
         align.match = match
         align.mismatch = mismatch
         align.seq1 = s1s
         align.qual1 = s1sq
-        align.qual2 = sqs1
+        align.qual2 = s2sq
         align.seq2 = s2s
         align.score = bestScore
         align.alignLength = cou
@@ -2611,12 +2611,12 @@ Module Bioinfo
         Dim mismatch As Integer
         Dim i, j As Integer
         Dim s1s As String
-        Dim s2s, sqs1, s1sq As String
-        Dim aaa As String
+        Dim s2s, s2sq, s1sq As String
+        Dim alignsString As String
         Dim cou As Integer
         Dim n1 As Integer
         Dim n2 As Integer
-        Dim s, ss, mms As Integer
+        Dim s1, s2, s3 As Integer
 
         n1 = seq1.Length
         n2 = seq2.Length
@@ -2630,25 +2630,25 @@ Module Bioinfo
         For i = 1 To seq1.Length
             For j = 1 To seq2.Length
                 If seq1Bytes(i - 1) = seq2Bytes(j - 1) Then
-                    s = fm(i - 1, j - 1) + MatchScore
+                    s1 = fm(i - 1, j - 1) + MatchScore
                 ElseIf seq1Bytes(i - 1) = Asc("X") Or seq2Bytes(j - 1) = Asc("X") Then
-                    s = fm(i - 1, j - 1) + MatchScore
+                    s1 = fm(i - 1, j - 1) + MatchScore
                 Else
-                    s = fm(i - 1, j - 1) + MismatchScore
+                    s1 = fm(i - 1, j - 1) + MismatchScore
 
                 End If
 
-                ss = fm(i - 1, j) + GapScore
-                mms = fm(i, j - 1) + GapScore
+                s2 = fm(i - 1, j) + GapScore
+                s3 = fm(i, j - 1) + GapScore
 
-                If s < 0 And ss < 0 And mms < 0 Then
+                If s1 < 0 And s2 < 0 And s3 < 0 Then
                     fm(i, j) = 0
-                ElseIf s >= ss And s >= mms Then
-                    fm(i, j) = s
-                ElseIf ss >= s And ss >= mms Then
-                    fm(i, j) = ss
+                ElseIf s1 >= s2 And s1 >= s3 Then
+                    fm(i, j) = s1
+                ElseIf s2 >= s1 And s2 >= s3 Then
+                    fm(i, j) = s2
                 Else
-                    fm(i, j) = mms
+                    fm(i, j) = s3
                 End If
             Next
         Next
@@ -2662,40 +2662,40 @@ Module Bioinfo
 
         bestScore = 0
 
-        Dim bestixy As Integer
-        Dim bestjxy As Integer
+        Dim besti As Integer
+        Dim bestj As Integer
 
         For i = 1 To seq1.Length
             For j = 1 To seq2.Length
                 If bestScore < fm(i, j) Then
                     bestScore = fm(i, j)
-                    bestixy = i
+                    besti = i
 
-                    bestjxy = j
+                    bestj = j
                 End If
             Next
         Next
 
 
-        i = bestixy
-        j = bestjxy
+        i = besti
+        j = bestj
 
         cou = 0
 
         While fm(i, j) > 0
 
-            s = fm(i - 1, j - 1)
-            ss = fm(i - 1, j)
-            mms = fm(i, j - 1)
+            s1 = fm(i - 1, j - 1)
+            s2 = fm(i - 1, j)
+            s3 = fm(i, j - 1)
 
-            If s >= ss And s >= mms Then
+            If s1 >= s2 And s1 >= s3 Then
                 i = i - 1
                 j = j - 1
                 align1(cou) = seq1Bytes(i)
                 align2(cou) = seq2Bytes(j)
                 alignQ1(cou) = phred(i)
                 alignQ2(cou) = phred2(j)
-            ElseIf ss >= s And ss >= mms Then
+            ElseIf s2 >= s1 And s2 >= s3 Then
                 i = i - 1
                 align1(cou) = seq1Bytes(i)
                 alignQ1(cou) = phred(i)
@@ -2745,12 +2745,12 @@ Module Bioinfo
         s1s = System.Text.ASCIIEncoding.ASCII.GetString(align1)
         s2s = System.Text.ASCIIEncoding.ASCII.GetString(align2)
         s1sq = System.Text.ASCIIEncoding.ASCII.GetString(alignQ1)
-        sqs1 = System.Text.ASCIIEncoding.ASCII.GetString(alignQ2)
-        aaa = System.Text.ASCIIEncoding.ASCII.GetString(aligns)
+        s2sq = System.Text.ASCIIEncoding.ASCII.GetString(alignQ2)
+        alignsString = System.Text.ASCIIEncoding.ASCII.GetString(aligns)
 
         If lastColumnStartJ > 0 Then
             s2s = VBLeft(seq2, lastColumnStartJ) + s2s
-            sqs1 = VBstring(" "c, lastColumnStartJ) + sqs1
+            s2sq = VBstring(" "c, lastColumnStartJ) + s2sq
         End If
 
         If lastColumnStartI > 0 Then
@@ -2761,7 +2761,7 @@ Module Bioinfo
         If lastColumnStartI > lastColumnStartJ Then
             blankstring = VBstring(" "c, lastColumnStartI - lastColumnStartJ)
             s2s = blankstring + s2s
-            sqs1 = blankstring + sqs1
+            s2sq = blankstring + s2sq
         End If
 
         If lastColumnStartI < lastColumnStartJ Then
@@ -2771,20 +2771,20 @@ Module Bioinfo
 
         End If
 
-        If aaa.Length < s1s.Length Then aaa = VBstring(" "c, s1s.Length - aaa.Length) + aaa
+        If alignsString.Length < s1s.Length Then alignsString = VBstring(" "c, s1s.Length - alignsString.Length) + alignsString
 
-        If bestjxy < n2 Then
-            s2s = s2s + VBRight(seq2, n2 - bestjxy)
-            sqs1 = sqs1 + VBstring(" "c, n2 - bestjxy)
+        If bestj < n2 Then
+            s2s = s2s + VBRight(seq2, n2 - bestj)
+            s2sq = s2sq + VBstring(" "c, n2 - bestj)
 
         End If
-        If bestixy < n1 Then
-            s1s = s1s + VBRight(seq1, n1 - bestixy)
-            s1sq = s1sq + VBstring(" "c, n1 - bestixy)
+        If besti < n1 Then
+            s1s = s1s + VBRight(seq1, n1 - besti)
+            s1sq = s1sq + VBstring(" "c, n1 - besti)
         End If
 
         If s1s.Length > s2s.Length Then
-            sqs1 = sqs1 + VBstring(" "c, s1s.Length - s2s.Length)
+            s2sq = s2sq + VBstring(" "c, s1s.Length - s2s.Length)
             s2s = s2s + VBstring(" "c, s1s.Length - s2s.Length)
         End If
         If s1s.Length < s2s.Length Then
@@ -2793,14 +2793,14 @@ Module Bioinfo
             s1s = s1s + VBstring(" "c, s2s.Length - s1s.Length)
         End If
 
-        If aaa.Length < s1s.Length Then aaa = aaa + VBstring(" "c, s1s.Length - aaa.Length)
+        If alignsString.Length < s1s.Length Then alignsString = alignsString + VBstring(" "c, s1s.Length - alignsString.Length)
 
-        align.aligns = aaa
+        align.aligns = alignsString
         align.match = match
         align.mismatch = mismatch
         align.seq1 = s1s
         align.qual1 = s1sq
-        align.qual2 = sqs1
+        align.qual2 = s2sq
         align.seq2 = s2s
         align.alignLength = cou
         align.score = bestScore
